@@ -280,6 +280,9 @@ Module basFile
       Else
         strAppPath = "\\" & strAppPath
       End If
+    ElseIf InStr(LCase(strAppPath), "file:/", vbBinaryCompare) = 1 Then
+      ' Mono gives "file:/app" for "file:///app/x.exe"; "/app" is the folder.
+      strAppPath = Mid(strAppPath, 6)
     End If
 
     Return strAppPath
