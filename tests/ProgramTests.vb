@@ -14,12 +14,11 @@ Public Class ProgramTests
     ''' </summary>
     Private Shared Function StartProgram(home As String, viaNamedRuntime As Boolean, ParamArray args() As String) As Process
         Dim folder = ProgramFolder()
-        Dim psi As New ProcessStartInfo("mono", String.Join(" ", args)) With {.UseShellExecute = False, .WorkingDirectory = folder}
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(folder, "jalnoNex.exe") & """ " & String.Join(" ", args)) With {.UseShellExecute = False, .WorkingDirectory = folder}
         If viaNamedRuntime Then
             psi.FileName = Path.Combine(folder, "jalnoNex")
             If Not File.Exists(psi.FileName) Then File.Copy(Process.GetCurrentProcess().MainModule.FileName, psi.FileName)
         End If
-        psi.Arguments = """" & Path.Combine(folder, "jalnoNex.exe") & """ " & psi.Arguments
         psi.EnvironmentVariables("XDG_CONFIG_HOME") = home
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         Return Process.Start(psi)
