@@ -30,8 +30,12 @@ Module basCommForm
         Dim Right As Integer
         Dim Bottom As Integer
     End Structure
-    Private Declare Function GetCursorPos Lib "user32" (ByVal lpPoint As pinfPOINTAPI) As Integer
-    Private Declare Function SetWindowsHookEx Lib "user32.dll" Alias "SetWindowsHookExA" (ByVal idHook As Integer, ByVal lpfn As Integer, ByVal hMod As Integer, ByVal dwThreadId As Integer) As Integer
+    Private Declare Function GetCursorPos Lib "user32" (ByRef lpPoint As pinfPOINTAPI) As Integer
+    Private Delegate Function CBTHookProc(ByVal nCode As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
+    ' Kept here so the delegate handed to SetWindowsHookEx is not collected while the hook is set.
+    Private mCBTHookProc As CBTHookProc = AddressOf MsgboxAtXyEq00CBTHookProc
+    Private Declare Function SetWindowsHookEx Lib "user32.dll" Alias "SetWindowsHookExA" (ByVal idHook As Integer, ByVal lpfn As CBTHookProc, ByVal hMod As Integer, ByVal dwThreadId As Integer) As Integer
+    Private Declare Function GetCurrentThreadId Lib "kernel32.dll" () As Integer
     Private Declare Function SetWindowPos Lib "user32.dll" (ByVal hWnd As Integer, ByVal hWndInsertAfter As Integer, ByVal x As Integer, ByVal y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal wFlags As Integer) As Integer
     Private Declare Function UnhookWindowsHookEx Lib "user32.dll" (ByVal hHook As Integer) As Integer
     Public Function pGetPrimaryScreenWH() As pinfWH
@@ -804,6 +808,8 @@ Module basCommForm
         '単位を変換
         mlngX = mlngX / 15
         mlngY = mlngY / 15
+        ' WH_CBT (5) on this thread; the hook procedure moves the box and unhooks itself.
+        mlngHandleToHookProc = SetWindowsHookEx(5, mCBTHookProc, 0, GetCurrentThreadId())
         '表示するMsgBox
         Return MsgBox(strMsg, intBt, strTitle)
     End Function

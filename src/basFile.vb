@@ -954,9 +954,8 @@ Module basFile
       Else
         strFiles = System.IO.Directory.GetFiles(strPath, "*." & strExtend, System.IO.SearchOption.TopDirectoryOnly)
       End If
-      ' UBound is one less than the number of matches: 3 files give 2 and none gives -1. A failed
-      ' search leaves 0.
-      pGetPath2FileCount = UBound(strFiles)
+      ' A failed search leaves 0.
+      pGetPath2FileCount = strFiles.Length
     Catch ex As Exception
 
     End Try
@@ -1050,6 +1049,7 @@ Module basFile
     Dim intF3 As Integer = 0
     Dim strExtends() As String = Nothing
     Dim strExtendTitles() As String = Nothing
+    Dim strFiles() As String = Nothing
     If strExtend = "" Then
       ReDim strExtends(0)
       strExtends(0) = "*.*"
@@ -1070,13 +1070,16 @@ Module basFile
       End If
       Try
         If bolSubFolder Then
-          rfileFull = System.IO.Directory.GetFiles(strPath, strExtends(intF), System.IO.SearchOption.AllDirectories)
+          strFiles = System.IO.Directory.GetFiles(strPath, strExtends(intF), System.IO.SearchOption.AllDirectories)
         Else
-          rfileFull = System.IO.Directory.GetFiles(strPath, strExtends(intF), System.IO.SearchOption.TopDirectoryOnly)
+          strFiles = System.IO.Directory.GetFiles(strPath, strExtends(intF), System.IO.SearchOption.TopDirectoryOnly)
         End If
-        If rfileFull.Length = 0 Then
+        If strFiles.Length = 0 Then
           Continue For
         End If
+        ReDim Preserve rfileFull(intF3 + UBound(strFiles))
+        Array.Copy(strFiles, 0, rfileFull, intF3, strFiles.Length)
+        intF3 = intF3 + strFiles.Length
         rCode = eRetCode.ok
       Catch ex As Exception
         Dim sterr As String = ""
@@ -1173,13 +1176,14 @@ Module basFile
 
     ' Without subfolders the method returns here, after the top folder only.
     If bolSubFolder = False Then
+      If bolMessage Then lblMessage.visible = bolVisible : lblMessage.text = strVisible
       Return (rCode)
     End If
 
     'サブフォルダ検索
     Try
       For intF = 0 To strExtends.Length - 1
-        enumFileTopFolder = System.IO.Directory.EnumerateDirectories(strPath, strExtends(intF), System.IO.SearchOption.TopDirectoryOnly)
+        enumFileTopFolder = System.IO.Directory.EnumerateDirectories(strPath, "*", System.IO.SearchOption.TopDirectoryOnly)
 
         ' Each immediate subfolder is searched with AllDirectories inside its own Try, so an
         ' unreadable subtree is skipped and the rest are still searched.
@@ -1269,9 +1273,8 @@ Module basFile
     Dim datNowDate As Date = CDate("00:00:00")
     Dim bolMesssage As Boolean = False
 
-    ' If a stop request was left set, every call returns failed here, before the top-level reset
-    ' below can clear it.
-    If pStopFileSerch Then
+    ' A stop request ends the recursive calls here; the top-level call clears it below.
+    If bolSaiki AndAlso pStopFileSerch Then
       Return eRetCode.failed
     End If
 
@@ -1537,7 +1540,7 @@ Module basFile
     Dim datNow As Date = Now
     Dim datNowDate As Date = CDate("00:00:00")
 
-    If pStopFileSerch Then
+    If bolSaiki AndAlso pStopFileSerch Then
       Return eRetCode.failed
     End If
 
@@ -1577,6 +1580,7 @@ Module basFile
         strPathFile = files(intCntF).ToString()
         infFile = pGetFileInfo(strPathFile, bolWaitMode)
 
+        bolFinePut = False
         If infFile.retCode = eRetCode.ok Then
           bolFinePut = True
         End If
@@ -1763,7 +1767,7 @@ Module basFile
       End If
     End If
 
-    Return eRetCode.ok
+    Return pGetPath2PathList
 
   End Function
 
@@ -1812,6 +1816,7 @@ Module basFile
     If miniFileName = "" Then miniFileName = pGetIniFileNameFull()
 
     intWork = WritePrivateProfileString(strSectionName, strKeyName, strData, miniFileName)
+    If intWork = 0 Then Return eRetCode.failed
 
     Return eRetCode.ok
 
@@ -2151,6 +2156,7 @@ Module basFile
     If strExplain <> "" Then
       strExplain = "保存に失敗しました." & vbCrLf & strExplain
       MsgBox(strExplain, vbCritical, "確認")
+      Return eRetCode.failed
 
     End If
 

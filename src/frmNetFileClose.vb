@@ -21,6 +21,7 @@ Public Class frmNetFileClose
             Me.Visible = False
             Me.Close()
             Me.Dispose()
+            Exit Sub
         End If
 
         basCommForm.pGetSaveFormSetting(basComm.eGetSave.eGet, Me, False, False, True, False, False, False)
@@ -28,8 +29,8 @@ Public Class frmNetFileClose
     End Sub
 
     Private Sub frmNetFileClose_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
-        ' Shown is handled only once per form.
-        If mbolShown Then
+        ' Shown is handled only once per form, and not at all by a second copy that Load closed.
+        If mbolShown OrElse Me.IsDisposed Then
             'すでに起動済み
             Exit Sub
         Else
@@ -280,6 +281,7 @@ Public Class frmNetFileClose
                 psExec.Start()
                 psExec.WaitForExit()
                 psExec.Close()
+                parmRetVal = basComm.eRetCode.ok
             End If
 
         Catch ex As Exception

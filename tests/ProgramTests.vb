@@ -44,6 +44,10 @@ Public Class ProgramTests
             WaitUntilLoaded(home, first)
             Dim second = StartProgram(home, True)
             Assert.True(second.WaitForExit(60000), "the second copy stayed open")
+            ClearRunFiles()
+            Dim secondAuto = StartProgram(home, True, "/S:AUTO")
+            Assert.True(secondAuto.WaitForExit(60000), "the second /S:AUTO copy stayed open")
+            Assert.Empty(Directory.GetFiles(ProgramFolder(), "*NetFileList*"))
             Assert.False(first.HasExited, "the first copy closed")
         Finally
             If Not first.HasExited Then first.Kill()
