@@ -2,7 +2,7 @@ Imports System.IO
 Imports Xunit
 
 ''' <summary>
-''' The file helpers of basFile: counting, listing and writing files.
+''' The file helpers of basFile: counting and listing files.
 ''' </summary>
 Public Class basFileTests
 
