@@ -5,7 +5,7 @@ Module basCommForm
     Private mlngX As Long = 0
     Private mlngY As Long = 0
     Private mlngHandleToHookProc As Long
-    Private ConstmAssembly As System.Reflection.Assembly
+    Private mAssembly As System.Reflection.Assembly
     'Set formatting.
     Public pDATAGRIDVIEW_FORMAT_NUMBER = "0.#"
     Public pDATAGRIDVIEW_DATE = "yyyy/MM/dd HH:mm:ss"
@@ -33,7 +33,7 @@ Module basCommForm
     Private Declare Function GetCursorPos Lib "user32" (ByRef lpPoint As pinfPOINTAPI) As Integer
     Private Delegate Function CBTHookProc(ByVal nCode As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
     ' Kept here so the delegate handed to SetWindowsHookEx is not collected while the hook is set.
-    Private mCBTHookProc As CBTHookProc = AddressOf MsgboxAtXyEq00CBTHookProc
+    Private mCBTHookProc As CBTHookProc = AddressOf MsgBoxXyCBTHookProc
     Private Declare Function SetWindowsHookEx Lib "user32.dll" Alias "SetWindowsHookExA" (ByVal idHook As Integer, ByVal lpfn As CBTHookProc, ByVal hMod As Integer, ByVal dwThreadId As Integer) As Integer
     Private Declare Function GetCurrentThreadId Lib "kernel32.dll" () As Integer
     Private Declare Function SetWindowPos Lib "user32.dll" (ByVal hWnd As Integer, ByVal hWndInsertAfter As Integer, ByVal x As Integer, ByVal y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal wFlags As Integer) As Integer
@@ -820,7 +820,7 @@ Module basCommForm
     '   wParam　メッセージのWPARAM定数。HWND（ウィンドウまたはダイアログボックスのハンドル）    ' 
     '   lParam　メッセージのLPARAM定数。（アクティブ化されているウインドウのハンドル）' 
     '-----------------------
-    Private Function MsgboxAtXyEq00CBTHookProc(ByVal nCode As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
+    Private Function MsgBoxXyCBTHookProc(ByVal nCode As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
         Const HCBT_ACTIVATE As Integer = 5
         Const HWND_TOPMOST As Integer = -1
         Const SWP_NOZORDER As Integer = 4
@@ -953,7 +953,7 @@ Module basCommForm
             objGrid.ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.EnableResizing
         End If
     End Sub
-    Public Function pExecuteElevated(ByVal strFileName As String, ByVal strArguments As String, ByVal strParentForm As System.Windows.Forms.Form, ByVal bolWaitExit As Boolean) As Boolean
+    Public Function pExecuteElevated(ByVal strFileName As String, ByVal strArguments As String, ByVal objParentForm As System.Windows.Forms.Form, ByVal bolWaitExit As Boolean) As Boolean
 
         ' You should add the confirmation that this file type
         ' is accepted by this program to prevent injection attacks.
@@ -967,10 +967,10 @@ Module basCommForm
         psi.FileName = strFileName
         psi.Verb = "runas"
         psi.Arguments = strArguments
-        If Not strParentForm Is Nothing Then
+        If Not objParentForm Is Nothing Then
             ' With a parent form, start errors are shown as a dialog owned by that window.
             psi.ErrorDialog = True
-            psi.ErrorDialogParentHandle = strParentForm.Handle
+            psi.ErrorDialogParentHandle = objParentForm.Handle
         End If
 
         Try
