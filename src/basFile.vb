@@ -362,20 +362,20 @@ Module basFile
   ''' failed means the file is missing or could be renamed.
   ''' </summary>
   Public Function pChk_FileUsing(strFileFull As String) As eRetCode
-    Dim pinfFN = New FileInfo(strFileFull)
+    Dim infFile = New FileInfo(strFileFull)
     Dim strF As String = strFileFull
-    If pinfFN.Exists = False Then
+    If infFile.Exists = False Then
       Return basComm.eRetCode.failed
     End If
 
     Try
       ' Renames to "<name>_BK_<timestamp>" and back. The rename only succeeds when no other handle
       ' blocks it.
-      pinfFN.MoveTo(Path.Combine(pinfFN.DirectoryName, pinfFN.Name & "_BK_" & Format(Now, "yyyyMMddhhmmss")))
+      infFile.MoveTo(Path.Combine(infFile.DirectoryName, infFile.Name & "_BK_" & Format(Now, "yyyyMMddhhmmss")))
       ' After the first MoveTo the FileInfo points at the backup. strF is the full original path,
       ' and Path.Combine returns a rooted second argument as is, so this moves the file back to
       ' where it was.
-      pinfFN.MoveTo(Path.Combine(pinfFN.DirectoryName, strF))
+      infFile.MoveTo(Path.Combine(infFile.DirectoryName, strF))
       Return basComm.eRetCode.failed
     Catch ex As Exception
       Return basComm.eRetCode.ok
@@ -746,15 +746,15 @@ Module basFile
 
   End Function
 
-  Public Sub pExecuteFile(stFrile As String)
+  Public Sub pExecuteFile(strFile As String)
 
     Dim sterr As String = ""
 
-    If stFrile = "" Then
+    If strFile = "" Then
     Else
 
       Try
-        Process.Start(stFrile)
+        Process.Start(strFile)
       Catch ex As Exception
         sterr = "pExecuteFile.でエラーがありました."
         sterr = sterr & vbCrLf & " " & ex.Message
@@ -823,7 +823,7 @@ Module basFile
 
     Dim utlExt As String
 
-    Dim wkVersion As String = ""
+    Dim wkPath As String = ""
     Dim wkName As String = ""
     Dim wkValue As String = ""
     Dim wkDrive As String = ""
@@ -867,12 +867,12 @@ Module basFile
         ' Example: "C:\data\sub\a.txt" has root "C:\" and rest "data\sub\a.txt", with the first
         ' "\" at index 4, so FolderTop is "C:\data". For "C:\a.txt" FolderTop is "C:\".
         wkDrive = System.IO.Path.GetPathRoot(pGetFileInfo.FullName)
-        wkVersion = pGetFileInfo.FullName.Replace(wkDrive, "")
-        intWork = wkVersion.IndexOf("\")
+        wkPath = pGetFileInfo.FullName.Replace(wkDrive, "")
+        intWork = wkPath.IndexOf("\")
         If intWork = -1 Then
           pGetFileInfo.FolderTop = wkDrive
         Else
-          pGetFileInfo.FolderTop = wkDrive & wkVersion.Substring(0, intWork)
+          pGetFileInfo.FolderTop = wkDrive & wkPath.Substring(0, intWork)
         End If
 
         pGetFileInfo.retCode = eRetCode.ok
@@ -2139,11 +2139,11 @@ Module basFile
     End If
 
     ' Opening the file is outside the Try, so a path or access error here goes to the caller.
-    Dim fr2 As StreamWriter = New StreamWriter(strFileFull, bolAppend, System.Text.Encoding.GetEncoding("Shift-JIS"))
+    Dim sw As StreamWriter = New StreamWriter(strFileFull, bolAppend, System.Text.Encoding.GetEncoding("Shift-JIS"))
 
     Try
-      fr2.WriteLine(strText)
-      fr2.Close()
+      sw.WriteLine(strText)
+      sw.Close()
 
     Catch ex As MissingMethodException
       strExplain = ex.Message
