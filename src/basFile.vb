@@ -275,7 +275,7 @@ Module basFile
     If InStr(LCase(strAppPath), "file:\", vbBinaryCompare) = 1 Then
       ' "file:\C:\app" becomes "C:\app". A bare "C:" gets a "\" so it stays a root path.
       strAppPath = Mid(strAppPath, 7)
-      If Right(strAppPath, "1") = ":" Then strAppPath = strAppPath & "\"
+      If Right(strAppPath, 1) = ":" Then strAppPath = strAppPath & "\"
       If strAppPath.IndexOf(":") > -1 Then
       Else
         strAppPath = "\\" & strAppPath
@@ -324,8 +324,6 @@ Module basFile
 
     '受けたパスが"\"で終わっているか確認
     If strWork = "\" Then
-      Return strPath & strFile
-    ElseIf strWork = "\" Then
       Return strPath & strFile
     End If
 
@@ -1324,7 +1322,7 @@ Module basFile
 
       Dim files() As String = System.IO.Directory.GetFiles(strPath)
       For intCntF = 0 To UBound(files)
-        strPathFile = files(intCntF).ToString()
+        strPathFile = files(intCntF)
         ' With bolWaitMode each file costs an extra 20 ms pause inside pGetFileInfo.
         infFile = pGetFileInfo(strPathFile, bolWaitMode)
 
@@ -1356,7 +1354,7 @@ Module basFile
 
           If bolFinePut Then
             lngUBoundA += 1
-            ReDim Preserve infFiles(lngUBoundA + 0)
+            ReDim Preserve infFiles(lngUBoundA)
             infFiles(lngUBoundA) = infFile
 
             ' The progress text is updated only on every tenth kept file (indexes 0, 10, 20 …).
@@ -1398,7 +1396,7 @@ Module basFile
           Else
             Dim files2() As String = System.IO.Directory.GetFiles(dirIn)
             For intCntF = 0 To UBound(files2)
-              strPathFile = files2(intCntF).ToString()
+              strPathFile = files2(intCntF)
               infFile = pGetFileInfo(strPathFile, bolWaitMode)
 
               If infFile.retCode = eRetCode.ok Then
@@ -1425,7 +1423,7 @@ Module basFile
 
                 If bolFinePut Then
                   lngUBoundA += 1
-                  ReDim Preserve infFiles(lngUBoundA + 0)
+                  ReDim Preserve infFiles(lngUBoundA)
                   infFiles(lngUBoundA) = infFile
                 End If
 
@@ -1474,7 +1472,7 @@ Module basFile
 
       For intCntF = 0 To lngUBoundA
         lngUBound += 1
-        ReDim Preserve rInfFiles(lngUBound + 0)
+        ReDim Preserve rInfFiles(lngUBound)
         rInfFiles(lngUBound) = infFiles(intCntF)
 
       Next intCntF
@@ -1577,7 +1575,7 @@ Module basFile
 
       Dim files() As String = System.IO.Directory.GetFiles(strPath, strMatchFile)
       For intCntF = 0 To UBound(files)
-        strPathFile = files(intCntF).ToString()
+        strPathFile = files(intCntF)
         infFile = pGetFileInfo(strPathFile, bolWaitMode)
 
         bolFinePut = False
@@ -1593,7 +1591,7 @@ Module basFile
 
         If bolFinePut Then
           lngUBoundA += 1
-          ReDim Preserve infFiles(lngUBoundA + 0)
+          ReDim Preserve infFiles(lngUBoundA)
           infFiles(lngUBoundA) = infFile
         End If
 
@@ -1623,7 +1621,7 @@ Module basFile
           Else
             Dim files2() As String = System.IO.Directory.GetFiles(dirIn, strMatchFile)
             For intCntF = 0 To UBound(files2)
-              strPathFile = files2(intCntF).ToString()
+              strPathFile = files2(intCntF)
               infFile = pGetFileInfo(strPathFile, bolWaitMode)
 
               If infFile.retCode = eRetCode.ok Then
@@ -1637,7 +1635,7 @@ Module basFile
 
                 If bolFinePut Then
                   lngUBoundA += 1
-                  ReDim Preserve infFiles(lngUBoundA + 0)
+                  ReDim Preserve infFiles(lngUBoundA)
                   infFiles(lngUBoundA) = infFile
                 End If
               End If
@@ -1689,7 +1687,7 @@ Module basFile
 
       For intCntF = 0 To lngUBoundA
         lngUBound += 1
-        ReDim Preserve rInfFiles(lngUBound + 0)
+        ReDim Preserve rInfFiles(lngUBound)
         rInfFiles(lngUBound) = infFiles(intCntF)
 
       Next intCntF
@@ -1778,8 +1776,7 @@ Module basFile
   Public Function pGetIniFileNameFull() As String
 
     Dim strPath As String = pPath2GalratecAppSettingDataRoute
-    Dim _
-    strFile As String = pGetApp2RouteExecuteName() & ".ini"
+    Dim strFile As String = pGetApp2RouteExecuteName() & ".ini"
 
     pCreatePath(strPath)
     Return pAdd_PathFile(strPath, strFile)
