@@ -130,7 +130,7 @@ Public Class frmNetFileClose
         sPath = basFile.pAdd_PathFile(sFilePath, sPath)
         Return sPath
     End Function
-    Private Function PutNetFileList(bolBefore As Boolean)
+    Private Function PutNetFileList(bolBefore As Boolean) As basComm.eRetCode
         Dim parmRetVal As basComm.eRetCode = basComm.eRetCode.failed
         Dim sFileNFL As String = GetTempFileToNetFileList(bolBefore)
         ' The first listing uses the Create batch; the second reuses the Delete batch name, which
